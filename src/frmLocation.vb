@@ -55,6 +55,10 @@ Public Class frmLocation
             For iIndex = strAddrs.GetLowerBound(0) To strAddrs.GetUpperBound(0)
                 xApp.ValueSet("LastUrl" & iIndex.ToString, strAddrs(iIndex))
             Next
+            ' Keys past the new end are emptied, so a deleted address does not come back.
+            For iIndex = strAddrs.GetUpperBound(0) + 1 To 1000
+                If xApp.ValueGet("LastUrl" & iIndex.ToString, "") <> "" Then xApp.ValueSet("LastUrl" & iIndex.ToString, "")
+            Next
             xApp.SaveData()
         Catch
         End Try
