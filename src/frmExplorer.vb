@@ -268,7 +268,7 @@ Public Class frmExplorer
                     ' A fragment gets the whole current address in front of it.
                     strTemp = strTemp.Insert(0, NetView.Url.AbsoluteUri)
                 ElseIf Not strTemp.Contains("://") Then
-                    strTemp = strTemp.Insert(0, NetView.Url.Scheme & Uri.SchemeDelimiter & NetView.Url.DnsSafeHost & modExplorer.AddIfNotThere(String.Join("", NetView.Url.Segments, 0, NetView.Url.Segments.GetUpperBound(0)), "/", True, True))
+                    strTemp = strTemp.Insert(0, NetView.Url.Scheme & Uri.SchemeDelimiter & NetView.Url.Authority & modExplorer.AddIfNotThere(String.Join("", NetView.Url.Segments, 0, NetView.Url.Segments.GetUpperBound(0)), "/", True, True))
                 End If
                 strData &= strTemp & Environment.NewLine
             End If
@@ -291,7 +291,7 @@ Public Class frmExplorer
                 If strTemp.StartsWith("#") Then
                     strTemp = strTemp.Insert(0, NetView.Url.AbsoluteUri)
                 ElseIf Not strTemp.Contains("://") Then
-                    strTemp = strTemp.Insert(0, NetView.Url.Scheme & Uri.SchemeDelimiter & NetView.Url.DnsSafeHost & modExplorer.AddIfNotThere(String.Join("", NetView.Url.Segments, 0, NetView.Url.Segments.GetUpperBound(0)), "/", True, True))
+                    strTemp = strTemp.Insert(0, NetView.Url.Scheme & Uri.SchemeDelimiter & NetView.Url.Authority & modExplorer.AddIfNotThere(String.Join("", NetView.Url.Segments, 0, NetView.Url.Segments.GetUpperBound(0)), "/", True, True))
                 End If
                 strData &= strTemp & Environment.NewLine
             End If
