@@ -60,12 +60,17 @@ Public Class clsDryNI
     Public Sub New(ByVal strFileName As String, ByVal MaxSizeOverRide As Integer)
         FileName = strFileName
         ' FileName has already built an empty table using the old limit. LoadData then rebuilds
-        ' it, so the override also reaches the Value column's MaxLength.
+        ' it. A table loaded from the file is given the override as its Value column's
+        ' MaxLength, unless stored values are longer.
         MaxValueSize = MaxSizeOverRide
         If FileName = "" Then
             Throw New System.InvalidOperationException("Unable to build Default filename:" & mstrFileName)
         End If
         LoadData()
+        Try
+            mdt.Columns(1).MaxLength = MaxValueSize
+        Catch
+        End Try
     End Sub
 
     ''' <summary>
@@ -421,7 +426,10 @@ Public Class clsDryNI
         End If
 
         If File.Exists(FileName) Then
-            mdt = DataTableFromXML(FileName)
+            Try
+                mdt = DataTableFromXML(FileName)
+            Catch
+            End Try
         Else
             'do nothing - mdt = Nothing
         End If

@@ -67,6 +67,12 @@ Public Class SettingsTests
         xStore.ValueSet("Plain", "abcdefgh")
         Assert.Equal("abcde", xStore.ValueGet("Plain", ""))
         Assert.Throws(Of ConstraintException)(Sub() xStore.ValueSet("Secret", "abc", "key"))
+        xStore.SaveData()
+
+        ' A larger limit given to the constructor holds for a file saved under the old one.
+        Dim xRaised As New clsDryNI(mstrFile, 60000)
+        xRaised.ValueSet("Plain", New String("x"c, 55000))
+        Assert.Equal(55000, xRaised.ValueGet("Plain", "").Length)
     End Sub
 
     <Fact>
