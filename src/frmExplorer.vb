@@ -42,11 +42,11 @@ Public Class frmExplorer
             ' tmp1A2B.txt in the temp folder.
             Dim sDir As String = Path.GetTempPath
             Dim nURL As String = Path.GetTempFileName
+            File.Delete(nURL)
             nURL = Path.GetFileNameWithoutExtension(nURL)
             nURL = nURL & ".txt"
             nURL = Path.Combine(sDir, nURL)
-            ' ASCII encoding turns every character outside ASCII into "?" in the written file.
-            Using sw As StreamWriter = New StreamWriter(nURL, False, System.Text.Encoding.ASCII)
+            Using sw As StreamWriter = New StreamWriter(nURL, False, System.Text.Encoding.UTF8)
                 sw.Write(strText)
                 sw.Flush()
                 sw.Close()
@@ -67,10 +67,11 @@ Public Class frmExplorer
             ' the markup.
             Dim sDir As String = Path.GetTempPath
             Dim nURL As String = Path.GetTempFileName
+            File.Delete(nURL)
             nURL = Path.GetFileNameWithoutExtension(nURL)
             nURL = nURL & ".htm"
             nURL = Path.Combine(sDir, nURL)
-            Using sw As StreamWriter = New StreamWriter(nURL, False, System.Text.Encoding.ASCII)
+            Using sw As StreamWriter = New StreamWriter(nURL, False, System.Text.Encoding.UTF8)
                 sw.Write(strHtml)
                 sw.Flush()
                 sw.Close()
@@ -193,9 +194,9 @@ Public Class frmExplorer
             If e.Shift And e.Alt And e.Control Then
                 Dim strLastUrl As String = ""
                 Try
-                    ' Before the first navigation Url is Nothing and the default throws; the empty
-                    ' Try then leaves strLastUrl as "".
-                    strLastUrl = xApp.ValueGet("LastURL", NetView.Url.AbsoluteUri)
+                    ' Before the first navigation Url is Nothing, and only the saved LastURL is
+                    ' offered.
+                    strLastUrl = xApp.ValueGet("LastURL", If(NetView.Url Is Nothing, "", NetView.Url.AbsoluteUri))
                 Catch
                 End Try
 
@@ -263,12 +264,14 @@ Public Class frmExplorer
             ' `p.htm`.
             If intPos > 0 Then
                 Dim strTemp As String = NetView.Document.Links(intCnt).OuterHtml.Substring(intPos + 7)
-                strTemp = strTemp.Substring(0, strTemp.IndexOf("""", 1))
+                strTemp = strTemp.Substring(0, strTemp.IndexOf(""""))
                 If strTemp.StartsWith("#") Then
                     ' A fragment gets the whole current address in front of it.
                     strTemp = strTemp.Insert(0, NetView.Url.AbsoluteUri)
                 ElseIf Not strTemp.Contains("://") Then
-                    strTemp = strTemp.Insert(0, NetView.Url.Scheme & Uri.SchemeDelimiter & NetView.Url.Authority & modExplorer.AddIfNotThere(String.Join("", NetView.Url.Segments, 0, NetView.Url.Segments.GetUpperBound(0)), "/", True, True))
+                    ' Relative, rooted ("/x") and parent ("../x") paths are resolved against the
+                    ' page's address.
+                    strTemp = New Uri(NetView.Url, strTemp).AbsoluteUri
                 End If
                 strData &= strTemp & Environment.NewLine
             End If
@@ -287,11 +290,11 @@ Public Class frmExplorer
             If intPos > 0 Then
                 ' The offset is 6, the length of ` src="`, using the same rules as the links list.
                 Dim strTemp As String = NetView.Document.Images(intCnt).OuterHtml.Substring(intPos + 6)
-                strTemp = strTemp.Substring(0, strTemp.IndexOf("""", 1))
+                strTemp = strTemp.Substring(0, strTemp.IndexOf(""""))
                 If strTemp.StartsWith("#") Then
                     strTemp = strTemp.Insert(0, NetView.Url.AbsoluteUri)
                 ElseIf Not strTemp.Contains("://") Then
-                    strTemp = strTemp.Insert(0, NetView.Url.Scheme & Uri.SchemeDelimiter & NetView.Url.Authority & modExplorer.AddIfNotThere(String.Join("", NetView.Url.Segments, 0, NetView.Url.Segments.GetUpperBound(0)), "/", True, True))
+                    strTemp = New Uri(NetView.Url, strTemp).AbsoluteUri
                 End If
                 strData &= strTemp & Environment.NewLine
             End If

@@ -124,13 +124,14 @@ Module modExplorer
             Dim strOut As String
 
             strPath = System.IO.Path.GetTempPath
-            ' GetTempFileName creates a file; only its base name is reused. For example,
+            ' GetTempFileName creates a file, deleted here; only its base name is reused. For example,
             ' "tmpAB12.tmp" becomes "tmpAB12.htm" in the same temp folder.
             strFN = System.IO.Path.GetTempFileName
+            System.IO.File.Delete(strFN)
             strFN = System.IO.Path.GetFileNameWithoutExtension(strFN) & ".htm"
             strOut = System.IO.Path.Combine(strPath, strFN)
 
-            Using sw As New System.IO.StreamWriter(strOut, False, System.Text.Encoding.ASCII)
+            Using sw As New System.IO.StreamWriter(strOut, False, System.Text.Encoding.UTF8)
                sw.Write("<html><img src=""" & strImage & """></html>")
                sw.Flush()
                sw.Close()

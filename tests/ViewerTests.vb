@@ -9,9 +9,11 @@ Public Class ViewerTests
 
     Private ReadOnly mstrDir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, Path.GetRandomFileName, "sub")).FullName
     Private ReadOnly mstrPage As String = Path.Combine(mstrDir, "page.htm")
-    Private ReadOnly mstrSource As String = "<html><head><title>Test Page</title></head><body>" & _
+    Private ReadOnly mstrSource As String = "<html><head><title>Test Page</title></head><body>Caf" & ChrW(233) & _
         "<a href=""other.htm"">relative</a> <a href=""#part2"">fragment</a> <a href=""http://example.org/x.htm"">absolute</a>" & _
-        "<img src=""pic.png""> <img src=""http://example.org/i.gif""></body></html>"
+        "<a href=""/root.htm"">rooted</a> <a href=""../up.htm"">parent</a>" & _
+        "<img src=""pic.png""> <img src=""http://example.org/i.gif""> <img src=""../up.png""></body></html>"
+    Private ReadOnly mstrParent As String = New Uri(Path.GetDirectoryName(mstrDir) & "/").AbsoluteUri
     Private ReadOnly mfrm As frmExplorer
 
     Public Sub New()
@@ -51,13 +53,14 @@ Public Class ViewerTests
     <Fact>
     Public Sub ShowLinksListsAbsoluteAddresses()
         Dim strBase As String = New Uri(mstrDir & "/").AbsoluteUri
-        Assert.Equal(strBase & "other.htm" & vbLf & strBase & "page.htm#part2" & vbLf & "http://example.org/x.htm" & vbLf, _
-                     NewWindowText(Keys.F11))
+        Assert.Equal(strBase & "other.htm" & vbLf & strBase & "page.htm#part2" & vbLf & "http://example.org/x.htm" & vbLf & _
+                     "file:///root.htm" & vbLf & mstrParent & "up.htm" & vbLf, NewWindowText(Keys.F11))
     End Sub
 
     <Fact>
     Public Sub ShowImagesListsAbsoluteAddresses()
-        Assert.Equal(New Uri(mstrDir & "/").AbsoluteUri & "pic.png" & vbLf & "http://example.org/i.gif" & vbLf, NewWindowText(Keys.F10))
+        Assert.Equal(New Uri(mstrDir & "/").AbsoluteUri & "pic.png" & vbLf & "http://example.org/i.gif" & vbLf & mstrParent & "up.png" & vbLf, _
+                     NewWindowText(Keys.F10))
     End Sub
 
     <Fact>
