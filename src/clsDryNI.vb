@@ -25,7 +25,7 @@ Public Class clsDryNI
 
 
     ''' <summary>
-    ''' Create New Instance of DryNI werking on assembly file
+    ''' Create New Instance of DryNI working on assembly file
     ''' </summary>
     ''' <remarks></remarks>
     Public Sub New()
@@ -257,8 +257,7 @@ Public Class clsDryNI
     End Function
     Public Function ValueGet(ByVal Item As String, ByVal DefaultValue As Boolean) As Boolean
         Try
-            Dim bln As Boolean = CBool(ValueGet(Item, CStr(DefaultValue)))
-            Return bln
+            Return CBool(ValueGet(Item, CStr(DefaultValue)))
         Catch
             Return DefaultValue
         End Try
@@ -447,7 +446,6 @@ Public Class clsDryNI
         End If
 
         iRowcnt = mdt.Rows.Count
-        If iRowcnt = 0 Then iRowcnt = 0
 
 
         Return iRowcnt
@@ -469,12 +467,11 @@ Public Class clsDryNI
         ' count.
         iRowCnt = DataTableToXML(mdt, FileName, XmlWriteMode.WriteSchema)
 
-        If iRowCnt = 0 Then iRowCnt = 0
         Return iRowCnt
     End Function
 
     ''' <summary>
-    ''' Returns a String of all values stored in Memory not the on disk Persistant variables
+    ''' Returns a String of all values stored in Memory not the on disk Persistent variables
     ''' </summary>
     ''' <returns>String of the format Item = Value</returns>
     ''' <remarks>Only returns valid items in DML Dataset</remarks>
@@ -566,25 +563,24 @@ Public Class clsDryNI
 
     Public Function DataTableFromXML(ByVal strFileName As String) As DataTable
         Dim ds As New DataSet
-        Dim dtRV As DataTable = Nothing
         Dim dt As DataTable = Nothing
         Dim MyDtFromXML As DataTable = Nothing
-        Dim xmlTextReader As StreamReader = Nothing
+        Dim srXML As StreamReader = Nothing
 
         Try
-            xmlTextReader = New System.IO.StreamReader(strFileName)
+            srXML = New System.IO.StreamReader(strFileName)
             Dim settings As New XmlReaderSettings
             ' A file containing a DTD fails to load, and no external resources are resolved.
             settings.DtdProcessing = DtdProcessing.Prohibit
             settings.XmlResolver = Nothing
-            If xmlTextReader Is Nothing = False Then ds.ReadXml(XmlReader.Create(xmlTextReader, settings))
+            If srXML Is Nothing = False Then ds.ReadXml(XmlReader.Create(srXML, settings))
         Catch ex As Exception
             Throw ex
         Finally
             Try
                 ' If the reader was never opened, this throws and is ignored.
-                xmlTextReader.Close()
-                xmlTextReader = Nothing
+                srXML.Close()
+                srXML = Nothing
             Catch
 
             End Try
@@ -592,8 +588,6 @@ Public Class clsDryNI
 
         Try
             If ds Is Nothing = False Then
-                MyDtFromXML = Nothing
-
                 ' Keeps the last table that has rows. If none has rows, the result is Nothing.
                 For Each dt In ds.Tables
                     If Not dt Is Nothing Then
@@ -602,13 +596,7 @@ Public Class clsDryNI
                 Next
             End If
 
-            If MyDtFromXML Is Nothing = False Then
-                dtRV = MyDtFromXML
-            Else
-                dtRV = Nothing
-            End If
-
-            Return dtRV
+            Return MyDtFromXML
 
         Catch ex As ArgumentException
             Throw ex
