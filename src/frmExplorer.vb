@@ -41,17 +41,17 @@ Public Class frmExplorer
             ' extension so the browser shows the content as plain text, e.g. tmp1A2B.tmp becomes
             ' tmp1A2B.txt in the temp folder.
             Dim sDir As String = Path.GetTempPath
-            Dim nURL As String = Path.GetTempFileName
-            File.Delete(nURL)
-            nURL = Path.GetFileNameWithoutExtension(nURL)
-            nURL = nURL & ".txt"
-            nURL = Path.Combine(sDir, nURL)
-            Using sw As StreamWriter = New StreamWriter(nURL, False, System.Text.Encoding.UTF8)
+            Dim strFile As String = Path.GetTempFileName
+            File.Delete(strFile)
+            strFile = Path.GetFileNameWithoutExtension(strFile)
+            strFile = strFile & ".txt"
+            strFile = Path.Combine(sDir, strFile)
+            Using sw As StreamWriter = New StreamWriter(strFile, False, System.Text.Encoding.UTF8)
                 sw.Write(strText)
                 sw.Flush()
                 sw.Close()
             End Using
-            NetView.Url = New Uri("file://" & nURL)
+            NetView.Url = New Uri("file://" & strFile)
         Catch ex As Exception
             Throw ex
         Finally
@@ -66,17 +66,17 @@ Public Class frmExplorer
             ' Same temp-file naming as LoadText, but the .htm extension makes the browser render
             ' the markup.
             Dim sDir As String = Path.GetTempPath
-            Dim nURL As String = Path.GetTempFileName
-            File.Delete(nURL)
-            nURL = Path.GetFileNameWithoutExtension(nURL)
-            nURL = nURL & ".htm"
-            nURL = Path.Combine(sDir, nURL)
-            Using sw As StreamWriter = New StreamWriter(nURL, False, System.Text.Encoding.UTF8)
+            Dim strFile As String = Path.GetTempFileName
+            File.Delete(strFile)
+            strFile = Path.GetFileNameWithoutExtension(strFile)
+            strFile = strFile & ".htm"
+            strFile = Path.Combine(sDir, strFile)
+            Using sw As StreamWriter = New StreamWriter(strFile, False, System.Text.Encoding.UTF8)
                 sw.Write(strHtml)
                 sw.Flush()
                 sw.Close()
             End Using
-            NetView.Url = New Uri("file://" & nURL)
+            NetView.Url = New Uri("file://" & strFile)
         Catch ex As Exception
             Throw ex
         Finally
@@ -188,7 +188,7 @@ Public Class frmExplorer
     Private Sub NetView_PreviewKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.PreviewKeyDownEventArgs) Handles NetView.PreviewKeyDown
         Try
             ' Static locals keep their values between key events for the life of the form.
-            Static intType As Integer = 0
+            Static intKey As Integer = 0
             Static intPrevious As Integer = 0
 
             If e.Shift And e.Alt And e.Control Then
@@ -200,7 +200,7 @@ Public Class frmExplorer
                 Catch
                 End Try
 
-                intType = e.KeyCode
+                intKey = e.KeyCode
 
                 If e.KeyCode = Windows.Forms.Keys.F12 Then
 
@@ -226,7 +226,7 @@ Public Class frmExplorer
                 ElseIf e.KeyCode = Windows.Forms.Keys.F1 Then
                     ' F1 toggles only when the previous combination key was not also F1, so a held
                     ' or repeated F1 flips the frame once.
-                    If intType <> intPrevious Then
+                    If intKey <> intPrevious Then
                         If IsShowing Then
                             InvokeHideControlBar()
                         Else
@@ -236,7 +236,7 @@ Public Class frmExplorer
                 End If
             End If
             ' Runs on every key, so any combination key resets the F1 check.
-            intPrevious = intType
+            intPrevious = intKey
         Catch ex As Exception
             ' Errors go to the title bar with the time instead of a dialog.
             Me.Text = Date.Now.ToShortTimeString & " - " & ex.Message
@@ -255,15 +255,13 @@ Public Class frmExplorer
 
     Public Sub InvokeShowLinks()
         Dim strData As String = ""
-        Dim intCnt As Integer = 0
         For Each link As HtmlElement In NetView.Document.Links
-            ' Links(intCnt) is the same element as link, because intCnt counts the loop passes.
-            Dim intPos As Integer = NetView.Document.Links(intCnt).OuterHtml.IndexOf(" href=""")
+            Dim intPos As Integer = link.OuterHtml.IndexOf(" href=""")
             ' The value starts 7 characters after the match, the length of ` href="`. For `<a
             ' href="p.htm">` the text after that is `p.htm">`, and it is cut at the quote to give
             ' `p.htm`.
             If intPos > 0 Then
-                Dim strTemp As String = NetView.Document.Links(intCnt).OuterHtml.Substring(intPos + 7)
+                Dim strTemp As String = link.OuterHtml.Substring(intPos + 7)
                 strTemp = strTemp.Substring(0, strTemp.IndexOf(""""))
                 If strTemp.StartsWith("#") Then
                     ' A fragment gets the whole current address in front of it.
@@ -275,7 +273,6 @@ Public Class frmExplorer
                 End If
                 strData &= strTemp & Environment.NewLine
             End If
-            intCnt += 1
         Next
         Dim xfrm As New frmExplorer
         xfrm.LoadText(strData)
@@ -284,12 +281,11 @@ Public Class frmExplorer
 
     Public Sub InvokeShowImages()
         Dim strData As String = ""
-        Dim intCnt As Integer = 0
-        For Each link As HtmlElement In NetView.Document.Images
-            Dim intPos As Integer = NetView.Document.Images(intCnt).OuterHtml.IndexOf(" src=""")
+        For Each img As HtmlElement In NetView.Document.Images
+            Dim intPos As Integer = img.OuterHtml.IndexOf(" src=""")
             If intPos > 0 Then
                 ' The offset is 6, the length of ` src="`, using the same rules as the links list.
-                Dim strTemp As String = NetView.Document.Images(intCnt).OuterHtml.Substring(intPos + 6)
+                Dim strTemp As String = img.OuterHtml.Substring(intPos + 6)
                 strTemp = strTemp.Substring(0, strTemp.IndexOf(""""))
                 If strTemp.StartsWith("#") Then
                     strTemp = strTemp.Insert(0, NetView.Url.AbsoluteUri)
@@ -298,7 +294,6 @@ Public Class frmExplorer
                 End If
                 strData &= strTemp & Environment.NewLine
             End If
-            intCnt += 1
         Next
         Dim xfrm As New frmExplorer
         xfrm.LoadText(strData)
