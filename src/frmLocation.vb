@@ -65,27 +65,27 @@ Public Class frmLocation
     End Sub
 
     Public Sub LoadFormSettings()
-        Dim strAdrs() As String
-        Dim strPath As String
+        Dim strAddrs() As String
+        Dim strURL As String
         Dim iIndex As Integer
 
         Try
             xApp.FormPositionGet(Me, Me.Name)
             Application.DoEvents()
             Me.Text = "Enter URL"
-            strAdrs = Nothing
-            strPath = ""
+            strAddrs = Nothing
+            strURL = ""
             iIndex = 0
             ' Reads LastUrl0 through LastUrl1000; an empty value is skipped rather than ending the
             ' scan, so gaps are allowed.
             Do
-                strPath = xApp.ValueGet("LastUrl" & iIndex.ToString, "")
-                If strPath = "" Then Else ArrayAddVal(strAdrs, strPath)
+                strURL = xApp.ValueGet("LastUrl" & iIndex.ToString, "")
+                If strURL = "" Then Else ArrayAddVal(strAddrs, strURL)
                 iIndex = iIndex + 1
             Loop Until iIndex > 1000
-            strAdrs = ArrayRemoveDuplicates(strAdrs, True)
-            strAdrs = ArrayRemoveEmpty(strAdrs)
-            lstURL.Items.AddRange(strAdrs)
+            strAddrs = ArrayRemoveDuplicates(strAddrs, True)
+            strAddrs = ArrayRemoveEmpty(strAddrs)
+            lstURL.Items.AddRange(strAddrs)
         Catch
         End Try
     End Sub
