@@ -79,7 +79,7 @@ namespace Mono.WebKit
         }
 
         // Answers a DOM interface's members by name: a property from the table, a collection's
-        // Count, indexer and a fresh enumerator from its list, and a default for anything else.
+        // fresh enumerator from its list, and a default for anything else.
         class Dom : RealProxy
         {
             readonly Dictionary<string, object> members;
@@ -103,10 +103,6 @@ namespace Mono.WebKit
                 object value = null;
                 if (items != null && call.MethodName == "GetEnumerator")
                     value = items.GetEnumerator();
-                else if (items != null && call.MethodName == "get_Count")
-                    value = items.Count;
-                else if (items != null && call.MethodName == "get_Item")
-                    value = items[(int)call.Args[0]];
                 else if (!members.TryGetValue(call.MethodName.Replace("get_", ""), out value) && type.IsValueType && type != typeof(void))
                     value = Activator.CreateInstance(type);
                 return new ReturnMessage(value, null, 0, call.LogicalCallContext, call);
